@@ -203,14 +203,11 @@ namespace Fennoren.Bill.Transaction
                 sbAddress_Store = new StringBuilder();
                 if ((StoreDetails.Attributes["Address3"].Value ?? "") != "")
                 {
-                    // Address3 is written with a leading comma even when it starts the second
-                    // line.
-                    sbAddress_Store.Append("," + StoreDetails.Attributes["Address3"].Value);
+                    sbAddress_Store.Append(StoreDetails.Attributes["Address3"].Value + ",");
                 }
 
                 if ((StoreDetails.Attributes["CityName"].Value ?? "") != "")
                 {
-                    // CityName is appended with no separator after Address3.
                     sbAddress_Store.Append(StoreDetails.Attributes["CityName"].Value);
                 }
                 if ((StoreDetails.Attributes["Pincode"].Value ?? "") != "")
