@@ -156,6 +156,7 @@ Public Class Banyan : Implements Interfaces.IPOPrint
             sr = New System.IO.StringReader(POCopyDetailXML)
             ds = New DataSet("Products")
             ds.ReadXml(sr)
+            ds.Tables(0).TableName = "Products"
             Dim ProductCount As Integer = ds.Tables(0).Rows.Count
 
             'STORING NODE IN XML NOE
