@@ -79,6 +79,16 @@ namespace Fennoren.Tests
         }
 
         [Fact]
+        public void EachPrintClosesItsConnection()
+        {
+            // More prints than the 100 connections that Npgsql's pool, and PostgreSQL by default, allow.
+            for (int i = 0; i <= 100; i++)
+            {
+                Assert.Equal("1", Print(1, 1));
+            }
+        }
+
+        [Fact]
         public void StoreWithoutDetailsGivesAMessageInsteadOf1()
         {
             CopyBill1(9, 1, 1, 5);

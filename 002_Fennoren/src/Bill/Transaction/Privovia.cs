@@ -65,12 +65,12 @@ namespace Fennoren.Bill.Transaction
 
             string result, path, TransactionKey;
             DbCommand cmd;
-            DbConnection ConWeb;
+            DbConnection ConWeb = null;
             string strStorecode;
             XmlDocument XMLBillHeader = new XmlDocument();
             string BillCopyHeader = "";
             XmlDocument XMLBillInfo;
-            StreamWriter Writer;
+            StreamWriter Writer = null;
             string Copy;
             string strStore;
 
@@ -153,8 +153,8 @@ namespace Fennoren.Bill.Transaction
                 XmlNode BillOptions = XMLResult.SelectSingleNode("//BillOptions/Parameter[@ParameterKey = 'PrintPatient']");
 
                 path = Print_FilePath + "\\" + TransactionKey + ".txt";
-                // FileMode.Create overwrites an earlier copy of the same bill. An exception thrown
-                // after this line leaves the writer and stream unclosed.
+                // FileMode.Create overwrites an earlier copy of the same bill. The finally block
+                // closes the writer, and with it the stream, when an exception is thrown.
                 FileStream Fw = new FileStream(path, FileMode.Create, FileAccess.Write);
                 Writer = new StreamWriter(Fw);
 
@@ -441,6 +441,17 @@ namespace Fennoren.Bill.Transaction
                 // Every failure, including a missing XML node or attribute, is swallowed and
                 // returned as its message text.
                 result1 = E.Message;
+            }
+            finally
+            {
+                if (Writer != null)
+                {
+                    Writer.Close();
+                }
+                if (ConWeb != null)
+                {
+                    ConWeb.Close();
+                }
             }
 
 
