@@ -173,7 +173,7 @@ Public Class Banyan : Implements Interfaces.IPOPrint
             Next Product
 
             ' The store code is taken from the header, replacing the StoreCode property value. A
-            ' zero skips the store lookup and leaves xmlDocStore unset for the lines below.
+            ' zero skips the store lookup, so the address stays empty and the client name is used.
             storecode = POHeader.Attributes("SCode").Value
             'BINDING AND CALLING OF STORED PROCEDURE TO GET COMPANY ADDRESS 
 
@@ -188,25 +188,25 @@ Public Class Banyan : Implements Interfaces.IPOPrint
             End If
 
 
-            StoreAttributes = xmlDocStore.DocumentElement.SelectSingleNode("//StoreDetails/Store")
+            StoreAttributes = xmlDocStore?.DocumentElement.SelectSingleNode("//StoreDetails/Store")
             ' Attributes(name) yields Nothing for a missing attribute, so every attribute read
-            ' here must be present in the lookup result.
-            If StoreAttributes.Attributes("StoreBrandName").Value <> "" Then
+            ' here must be present in a store lookup result.
+            If StoreAttributes?.Attributes("StoreBrandName").Value <> "" Then
                 ClientName = StoreAttributes.Attributes("StoreBrandName").Value
             Else
                 ClientName = Fennoren.Shopaid.Data4Sql.Setup.GetClientName(Con)
             End If
             report.lblStoreAddress.Text = ClientName
-            If StoreAttributes.Attributes("Address1").Value <> "" Then
+            If StoreAttributes?.Attributes("Address1").Value <> "" Then
                 CompleteAdress.Append(StoreAttributes.Attributes("Address1").Value & vbCrLf)
             End If
-            If StoreAttributes.Attributes("Address2").Value <> "" Then
+            If StoreAttributes?.Attributes("Address2").Value <> "" Then
                 CompleteAdress.Append(StoreAttributes.Attributes("Address2").Value & vbCrLf)
             End If
-            If StoreAttributes.Attributes("Address3").Value <> "" Then
+            If StoreAttributes?.Attributes("Address3").Value <> "" Then
                 CompleteAdress.Append(StoreAttributes.Attributes("Address3").Value & vbCrLf)
             End If
-            If StoreAttributes.Attributes("LandLine").Value <> "" Then
+            If StoreAttributes?.Attributes("LandLine").Value <> "" Then
                 ' The phone number is the last line, so no line break follows it.
                 CompleteAdress.Append("Phone : " & StoreAttributes.Attributes("LandLine").Value)
             End If
@@ -228,28 +228,28 @@ Public Class Banyan : Implements Interfaces.IPOPrint
             End If
 
 
-            SupplierAttributes = xmlDocSupplier.DocumentElement.SelectSingleNode("//SupplierDetails/Supplier")
+            SupplierAttributes = xmlDocSupplier?.DocumentElement.SelectSingleNode("//SupplierDetails/Supplier")
 
-            If SupplierAttributes.Attributes("SupplierName").Value <> "" Or SupplierAttributes.Attributes("SupplierName").Value IsNot Nothing Then
+            If SupplierAttributes?.Attributes("SupplierName").Value <> "" Or SupplierAttributes?.Attributes("SupplierName").Value IsNot Nothing Then
                         ReportMode = SupplierAttributes.Attributes("SupplierName").Value
             End If
             report.lblSupplierAddress.Text = ReportMode
 
-            If SupplierAttributes.Attributes("SupplierName").Value <> "" Then
+            If SupplierAttributes?.Attributes("SupplierName").Value <> "" Then
                 ' The name is followed by a comma and a line break, ahead of the address lines.
                 suppAddress.Append(SupplierAttributes.Attributes("SupplierName").Value & ", " & vbCrLf)
             End If
 
-            If SupplierAttributes.Attributes("SPAddress1").Value <> "" Then
+            If SupplierAttributes?.Attributes("SPAddress1").Value <> "" Then
                 suppAddress.Append(SupplierAttributes.Attributes("SPAddress1").Value & vbCrLf)
             End If
-            If SupplierAttributes.Attributes("SPAddress2").Value <> "" Then
+            If SupplierAttributes?.Attributes("SPAddress2").Value <> "" Then
                 suppAddress.Append(SupplierAttributes.Attributes("SPAddress2").Value & vbCrLf)
             End If
-            If SupplierAttributes.Attributes("SPAddress3").Value <> "" Then
+            If SupplierAttributes?.Attributes("SPAddress3").Value <> "" Then
                 suppAddress.Append(SupplierAttributes.Attributes("SPAddress3").Value & vbCrLf)
             End If
-            If SupplierAttributes.Attributes("SPLandLine").Value <> "" Then
+            If SupplierAttributes?.Attributes("SPLandLine").Value <> "" Then
                 suppAddress.Append(SupplierAttributes.Attributes("SPLandLine").Value)
             End If
             report.lblSupplierAddress.Text = suppAddress.ToString()
@@ -261,7 +261,7 @@ Public Class Banyan : Implements Interfaces.IPOPrint
             ' The validity day count arrives as text and is compared numerically. With 30 days,
             ' the label shows the PO date plus 30 days as day/month/year. With 0, the label keeps
             ' its designed text.
-            If SupplierAttributes.Attributes("POValidityDays").Value <> 0 Then
+            If SupplierAttributes?.Attributes("POValidityDays").Value <> 0 Then
                 RecieveDate = CDate(Helper.DateFormat(POHeader.Attributes("PODate").Value)).AddDays(SupplierAttributes.Attributes("POValidityDays").Value)
                 report.lblValidUpto.Text = Format(CDate(RecieveDate), "dd/MM/yyyy")
             End If

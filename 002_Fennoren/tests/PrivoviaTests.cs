@@ -89,6 +89,18 @@ namespace Fennoren.Tests
         }
 
         [Fact]
+        public void StoreCodeZeroPrintsWithoutTheStoreLines()
+        {
+            CopyBill1(0, 1, 1, 5);
+            Assert.Equal("1", Print(0, 1));
+            string[] lines = PrintedLines(1);
+
+            Assert.Equal("", lines[1].Trim());
+            Assert.Equal("", lines[2].Trim());
+            Assert.Equal("Name : 1 - Ravi Kumar", lines[6].Trim());
+        }
+
+        [Fact]
         public void StoreWithoutDetailsGivesAMessageInsteadOf1()
         {
             CopyBill1(9, 1, 1, 5);

@@ -166,8 +166,7 @@ namespace Fennoren.Bill.Transaction
                 strStore = Conversions.ToString(Print_StoreCode);
 
                 // A store code that evaluates to zero skips the lookup. XmlStoreAddress4PrintOut
-                // then stays null, and the next statement throws a NullReferenceException that the
-                // catch turns into the result.
+                // then stays null, and the store's address, DL and TIN lines print empty.
                 if (Conversion.Val(strStore) != 0.0)
                 {
                     result = Helper.GetResult4StoredProcedure("ssp_GetStoreDetails4PrintOut", strStore);
@@ -184,39 +183,39 @@ namespace Fennoren.Bill.Transaction
                     }
                 }
 
-                StoreDetails = XmlStoreAddress4PrintOut.DocumentElement.SelectSingleNode("//StoreDetails/Store");
+                StoreDetails = XmlStoreAddress4PrintOut?.DocumentElement.SelectSingleNode("//StoreDetails/Store");
 
                 StringBuilder sbAddress_Store = new StringBuilder();
                 // Every listed attribute must exist on the Store node. A missing one throws before
                 // the null check is reached.
-                if ((StoreDetails.Attributes["Address1"].Value ?? "") != "")
+                if ((StoreDetails?.Attributes["Address1"].Value ?? "") != "")
                 {
                     sbAddress_Store.Append(StoreDetails.Attributes["Address1"].Value);
                 }
 
-                if ((StoreDetails.Attributes["Address2"].Value ?? "") != "")
+                if ((StoreDetails?.Attributes["Address2"].Value ?? "") != "")
                 {
                     sbAddress_Store.Append("," + StoreDetails.Attributes["Address2"].Value);
                 }
 
                 Writer.WriteLine(sbAddress_Store.ToString().PadLeft((int)System.Math.Round((40 + sbAddress_Store.ToString().Length / 2.0))));
                 sbAddress_Store = new StringBuilder();
-                if ((StoreDetails.Attributes["Address3"].Value ?? "") != "")
+                if ((StoreDetails?.Attributes["Address3"].Value ?? "") != "")
                 {
                     sbAddress_Store.Append(StoreDetails.Attributes["Address3"].Value + ",");
                 }
 
-                if ((StoreDetails.Attributes["CityName"].Value ?? "") != "")
+                if ((StoreDetails?.Attributes["CityName"].Value ?? "") != "")
                 {
                     sbAddress_Store.Append(StoreDetails.Attributes["CityName"].Value);
                 }
-                if ((StoreDetails.Attributes["Pincode"].Value ?? "") != "")
+                if ((StoreDetails?.Attributes["Pincode"].Value ?? "") != "")
                 {
                     sbAddress_Store.Append(" " + StoreDetails.Attributes["Pincode"].Value);
                 }
 
                 Writer.WriteLine(sbAddress_Store.ToString().PadLeft((int)System.Math.Round((40 + sbAddress_Store.ToString().Length / 2.0))));
-                if ((StoreDetails.Attributes["LandLine"].Value ?? "") != "")
+                if ((StoreDetails?.Attributes["LandLine"].Value ?? "") != "")
                 {
                     Writer.WriteLine(" Phone No : ".PadLeft(40) + StoreDetails.Attributes["LandLine"].Value);
                 }
@@ -392,14 +391,14 @@ namespace Fennoren.Bill.Transaction
 
                 sbAddress_Store.Remove(0, sbAddress_Store.Length);
 
-                if(StoreDetails.Attributes["DLNumber"].Value != "")
+                if((StoreDetails?.Attributes["DLNumber"].Value ?? "") != "")
                 {
                     // Any cut to 75 characters applies after CRLF is appended, so a long DL number
                     // loses its line break. "SIGN" follows the TIN number with no space.
                     sbAddress_Store.Append(Strings.Left("DLNo: " + StoreDetails.Attributes["DLNumber"].Value + "\r\n", 75));
                 }
 
-                if (StoreDetails.Attributes["TINNumber"].Value != "")
+                if ((StoreDetails?.Attributes["TINNumber"].Value ?? "") != "")
                 {
                     sbAddress_Store.Append(Strings.Left("TIN No: " + StoreDetails.Attributes["TINNumber"].Value + "SIGN", 75));
                 }
