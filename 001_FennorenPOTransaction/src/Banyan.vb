@@ -149,7 +149,7 @@ Public Class Banyan : Implements Interfaces.IPOPrint
                     xmlDocPOCopyDetail.LoadXml(POCopyDetailXML)
                 End If
             Else
-                Throw New ApplicationException(POCopyHeaderXML & " - ssp_POCopyDetailXML")
+                Throw New ApplicationException(POCopyDetailXML & " - ssp_POCopyDetailXML")
             End If
 
             'LOADING DATASET FROM XML

@@ -305,7 +305,7 @@ namespace Fennoren.Bill.Transaction
                 TempValue = TempValue + "Particulars".PadRight(24) + " ";
                 TempValue = TempValue + "Mfg Name".PadRight(10) + " ";
                 TempValue = TempValue + "Batch".PadRight(7) + " ";
-                TempValue = TempValue + "Expiry".PadRight(11) + " ";
+                TempValue = TempValue + "Expiry".PadRight(7) + " ";
                 TempValue = TempValue + "Rate".PadRight(11) + " ";
 
                 TempValue = TempValue + "Amount".PadRight(10);
@@ -349,9 +349,6 @@ namespace Fennoren.Bill.Transaction
                         sb_CONSOLIDATEDBill.Append(System.Convert.ToString(Strings.Left(BillProduct.Attributes["ProductName"].Value.PadRight(24), 24) + " "));
                         sb_CONSOLIDATEDBill.Append(System.Convert.ToString(Strings.Left(BillProduct.Attributes["ManufacturerCode"].Value.PadRight(10), 10) + " "));
                         sb_CONSOLIDATEDBill.Append(System.Convert.ToString(Strings.Left(BillProduct.Attributes["BatchDescription"].Value.PadRight(7), 7) + " "));
-                        // The expiry column is 7 wide here, while the header gives it 11 plus a
-                        // space. Data columns from Expiry onward therefore do not line up with
-                        // their headings.
                         sb_CONSOLIDATEDBill.Append(System.Convert.ToString(Strings.Left(ExpDate.PadRight(7), 7) + " "));
                         sb_CONSOLIDATEDBill.Append(System.Convert.ToString(BillProduct.Attributes["MRP"].Value.PadLeft(11) + " "));
                         sb_CONSOLIDATEDBill.Append(System.Convert.ToString(BillProduct.Attributes["Amount"].Value.PadLeft(11)));
