@@ -72,7 +72,6 @@ namespace Fennoren.Bill.Transaction
             XmlDocument XMLBillInfo;
             StreamWriter Writer = null;
             string Copy;
-            string strStore;
 
             string TempValue = "";
 
@@ -119,10 +118,10 @@ namespace Fennoren.Bill.Transaction
 
                 // Of the four feed settings read here, only ForwardFeedLen is used below. It sets
                 // the blank lines after the last rule.
-                ForwardFeedLen = Conversions.ToInteger(BillPrintHelper.GetForwardFeedLen(ConWeb, Conversions.ToInteger(strStorecode)));
-                BottomLines = Conversions.ToInteger(BillPrintHelper.GetBottomLines(ConWeb, Conversions.ToInteger(strStorecode)));
-                TopLines = Conversions.ToInteger(BillPrintHelper.GetTopLines(ConWeb, Conversions.ToInteger(strStorecode)));
-                NoofLines = Conversions.ToInteger(BillPrintHelper.GetNoofLines(ConWeb, Conversions.ToInteger(strStorecode)));
+                ForwardFeedLen = Conversions.ToInteger(BillPrintHelper.GetForwardFeedLen(ConWeb, Print_StoreCode));
+                BottomLines = Conversions.ToInteger(BillPrintHelper.GetBottomLines(ConWeb, Print_StoreCode));
+                TopLines = Conversions.ToInteger(BillPrintHelper.GetTopLines(ConWeb, Print_StoreCode));
+                NoofLines = Conversions.ToInteger(BillPrintHelper.GetNoofLines(ConWeb, Print_StoreCode));
 
                 ht.Add("bDate", Print_TransactionDate);
                 ht.Add("bSeries", Print_TransactionSeries);
@@ -163,13 +162,12 @@ namespace Fennoren.Bill.Transaction
                 // Centres the text on an 80-column line by padding to half the width plus half the
                 // length. For example, a 20-character name pads to 50, giving 30 leading spaces.
                 Writer.WriteLine(Copy.PadLeft((int)System.Math.Round(40.0 + Copy.Length / 2.0)));
-                strStore = Conversions.ToString(Print_StoreCode);
 
                 // A store code that evaluates to zero skips the lookup. XmlStoreAddress4PrintOut
                 // then stays null, and the store's address, DL and TIN lines print empty.
-                if (Conversion.Val(strStore) != 0.0)
+                if (Conversion.Val(strStorecode) != 0.0)
                 {
-                    result = Helper.GetResult4StoredProcedure("ssp_GetStoreDetails4PrintOut", strStore);
+                    result = Helper.GetResult4StoredProcedure("ssp_GetStoreDetails4PrintOut", strStorecode);
                     if (result.Contains("<StoreDetails>"))
                     {
                         XmlStoreAddress4PrintOut = new XmlDocument();
@@ -258,14 +256,14 @@ namespace Fennoren.Bill.Transaction
                     Writer.Write("Add : ");
                     if (LFCustomerDetails != null)
                     {
-                        if (LFCustomerDetails.Attributes["CAAddress1"].Value.ToString() != "")
+                        if (LFCustomerDetails.Attributes["CAAddress1"].Value != "")
                         {
-                            sbAddress_Store.Append(LFCustomerDetails.Attributes["CAAddress1"].Value.ToString() + ",");
+                            sbAddress_Store.Append(LFCustomerDetails.Attributes["CAAddress1"].Value + ",");
                         }
 
-                        if (LFCustomerDetails.Attributes["CAAddress2"].Value.ToString() != "")
+                        if (LFCustomerDetails.Attributes["CAAddress2"].Value != "")
                         {
-                            sbAddress_Store.Append(LFCustomerDetails.Attributes["CAAddress2"].Value.ToString() + ",");
+                            sbAddress_Store.Append(LFCustomerDetails.Attributes["CAAddress2"].Value + ",");
                         }
                     }
 
@@ -277,19 +275,19 @@ namespace Fennoren.Bill.Transaction
                     Writer.Write("      ");
                     if (LFCustomerDetails != null)
                     {
-                        if (LFCustomerDetails.Attributes["CAAddress3"].Value.ToString() != "")
+                        if (LFCustomerDetails.Attributes["CAAddress3"].Value != "")
                         {
-                            sbAddress_Store.Append(LFCustomerDetails.Attributes["CAAddress3"].Value.ToString() + ",");
+                            sbAddress_Store.Append(LFCustomerDetails.Attributes["CAAddress3"].Value + ",");
                         }
 
-                        if (LFCustomerDetails.Attributes["CACityName"].Value.ToString() != "")
+                        if (LFCustomerDetails.Attributes["CACityName"].Value != "")
                         {
-                            sbAddress_Store.Append(LFCustomerDetails.Attributes["CACityName"].Value.ToString() + "-");
+                            sbAddress_Store.Append(LFCustomerDetails.Attributes["CACityName"].Value + "-");
                         }
 
-                        if (LFCustomerDetails.Attributes["CAPinCode"].Value.ToString() != "")
+                        if (LFCustomerDetails.Attributes["CAPinCode"].Value != "")
                         {
-                            sbAddress_Store.Append(LFCustomerDetails.Attributes["CAPinCode"].Value.ToString() + ".");
+                            sbAddress_Store.Append(LFCustomerDetails.Attributes["CAPinCode"].Value + ".");
                         }
                     }
 
@@ -326,15 +324,15 @@ namespace Fennoren.Bill.Transaction
                         // parts are read as month/year. A year longer than two digits keeps its
                         // last two. For example, "15/08/2014" gives "08/14" and "08/2014" gives
                         // "08/14". A single-part value throws on index 1.
-                        if (Operators.CompareString(BillProduct.Attributes["ExpiryDate"].Value, "", false) != 0)
+                        if (BillProduct.Attributes["ExpiryDate"].Value != "")
                         {
                             if (BillProduct.Attributes["ExpiryDate"].Value.Split('/').Length > 2)
                             {
-                                ExpDate = BillProduct.Attributes["ExpiryDate"].Value.Split('/')[1] + "/" + Conversions.ToString(Interaction.IIf((BillProduct.Attributes["ExpiryDate"].Value.Split('/')[2].Length > 2), Strings.Right(BillProduct.Attributes["ExpiryDate"].Value.Split('/')[2], 2), BillProduct.Attributes["ExpiryDate"].Value.Split('/')[2]));
+                                ExpDate = BillProduct.Attributes["ExpiryDate"].Value.Split('/')[1] + "/" + (BillProduct.Attributes["ExpiryDate"].Value.Split('/')[2].Length > 2 ? Strings.Right(BillProduct.Attributes["ExpiryDate"].Value.Split('/')[2], 2) : BillProduct.Attributes["ExpiryDate"].Value.Split('/')[2]);
                             }
                             else
                             {
-                                ExpDate = BillProduct.Attributes["ExpiryDate"].Value.Split('/')[0] + "/" + Conversions.ToString(Interaction.IIf((BillProduct.Attributes["ExpiryDate"].Value.Split('/')[1].Length > 2), Strings.Right(BillProduct.Attributes["ExpiryDate"].Value.Split('/')[1], 2), BillProduct.Attributes["ExpiryDate"].Value.Split('/')[1]));
+                                ExpDate = BillProduct.Attributes["ExpiryDate"].Value.Split('/')[0] + "/" + (BillProduct.Attributes["ExpiryDate"].Value.Split('/')[1].Length > 2 ? Strings.Right(BillProduct.Attributes["ExpiryDate"].Value.Split('/')[1], 2) : BillProduct.Attributes["ExpiryDate"].Value.Split('/')[1]);
                             }
                         }
                         else
@@ -345,13 +343,13 @@ namespace Fennoren.Bill.Transaction
                         // Quantity, MRP and Amount are only padded, never cut, so a long value
                         // pushes later columns right. The text columns are padded and then cut to
                         // an exact width.
-                        sb_CONSOLIDATEDBill.Append(System.Convert.ToString(BillProduct.Attributes["Quantity"].Value.PadLeft(4) + " "));
-                        sb_CONSOLIDATEDBill.Append(System.Convert.ToString(Strings.Left(BillProduct.Attributes["ProductName"].Value.PadRight(24), 24) + " "));
-                        sb_CONSOLIDATEDBill.Append(System.Convert.ToString(Strings.Left(BillProduct.Attributes["ManufacturerCode"].Value.PadRight(10), 10) + " "));
-                        sb_CONSOLIDATEDBill.Append(System.Convert.ToString(Strings.Left(BillProduct.Attributes["BatchDescription"].Value.PadRight(7), 7) + " "));
-                        sb_CONSOLIDATEDBill.Append(System.Convert.ToString(Strings.Left(ExpDate.PadRight(7), 7) + " "));
-                        sb_CONSOLIDATEDBill.Append(System.Convert.ToString(BillProduct.Attributes["MRP"].Value.PadLeft(11) + " "));
-                        sb_CONSOLIDATEDBill.Append(System.Convert.ToString(BillProduct.Attributes["Amount"].Value.PadLeft(11)));
+                        sb_CONSOLIDATEDBill.Append(BillProduct.Attributes["Quantity"].Value.PadLeft(4) + " ");
+                        sb_CONSOLIDATEDBill.Append(Strings.Left(BillProduct.Attributes["ProductName"].Value.PadRight(24), 24) + " ");
+                        sb_CONSOLIDATEDBill.Append(Strings.Left(BillProduct.Attributes["ManufacturerCode"].Value.PadRight(10), 10) + " ");
+                        sb_CONSOLIDATEDBill.Append(Strings.Left(BillProduct.Attributes["BatchDescription"].Value.PadRight(7), 7) + " ");
+                        sb_CONSOLIDATEDBill.Append(Strings.Left(ExpDate.PadRight(7), 7) + " ");
+                        sb_CONSOLIDATEDBill.Append(BillProduct.Attributes["MRP"].Value.PadLeft(11) + " ");
+                        sb_CONSOLIDATEDBill.Append(BillProduct.Attributes["Amount"].Value.PadLeft(11));
                         Writer.WriteLine(sb_CONSOLIDATEDBill.ToString());
                     }
 
