@@ -71,9 +71,9 @@ namespace Fennoren.Bill.Transaction
             string BillCopyHeader = "";
             XmlDocument XMLBillInfo;
             StreamWriter Writer = null;
-            string Copy;
+            string ClientName;
 
-            string TempValue = "";
+            string TextLine = "";
 
             XmlDocument XmlStoreAddress4PrintOut = null;
             XmlDocument XmlCustomer;
@@ -85,10 +85,10 @@ namespace Fennoren.Bill.Transaction
             string LineBreaks ="";
             int j;
             int i;
-            string result1 ="1";
+            string Status ="1";
             XmlNode StoreDetails;
             XmlNode LFCustomerDetails = null;
-            int MaximumLines = 80;
+            int PageWidth = 80;
             // Passed to both bill queries as the copy selector. Nothing else in this method reads
             // it.
             int Billcopy = 2;
@@ -157,11 +157,11 @@ namespace Fennoren.Bill.Transaction
                 FileStream Fw = new FileStream(path, FileMode.Create, FileAccess.Write);
                 Writer = new StreamWriter(Fw);
 
-                Copy = Setup.GetClientName(ConWeb);
+                ClientName = Setup.GetClientName(ConWeb);
 
                 // Centres the text on an 80-column line by padding to half the width plus half the
                 // length. For example, a 20-character name pads to 50, giving 30 leading spaces.
-                Writer.WriteLine(Copy.PadLeft((int)System.Math.Round(40.0 + Copy.Length / 2.0)));
+                Writer.WriteLine(ClientName.PadLeft((int)System.Math.Round(40.0 + ClientName.Length / 2.0)));
 
                 // A store code that evaluates to zero skips the lookup. XmlStoreAddress4PrintOut
                 // then stays null, and the store's address, DL and TIN lines print empty.
@@ -229,7 +229,7 @@ namespace Fennoren.Bill.Transaction
 
                 Writer.WriteLine(("Dr : " + BillHeader.Attributes["DoctorName"].Value).PadRight(40));
 
-                Writer.WriteLine(("Name : " + BillHeader.Attributes["CustomerCode"].Value + " - " + BillHeader.Attributes["CustomerName"].Value).PadRight(80));
+                Writer.WriteLine(("Name : " + BillHeader.Attributes["CustomerCode"].Value + " - " + BillHeader.Attributes["CustomerName"].Value).PadRight(PageWidth));
 
                     // The builder is reused as a scratch buffer for the customer address lines.
                     sbAddress_Store.Remove(0,sbAddress_Store.Length);
@@ -294,24 +294,24 @@ namespace Fennoren.Bill.Transaction
                     Writer.WriteLine(Strings.Left(sbAddress_Store.ToString(), 75));
                     sbAddress_Store.Remove(0, sbAddress_Store.Length);
 
-                for (i = 1; i <= MaximumLines; i++)
+                for (i = 1; i <= PageWidth; i++)
                 {
                     Writer.Write("-");
                 }
 
-                TempValue = TempValue + "Qty".PadLeft(4) + " ";
-                TempValue = TempValue + "Particulars".PadRight(24) + " ";
-                TempValue = TempValue + "Mfg Name".PadRight(10) + " ";
-                TempValue = TempValue + "Batch".PadRight(7) + " ";
-                TempValue = TempValue + "Expiry".PadRight(7) + " ";
-                TempValue = TempValue + "Rate".PadRight(11) + " ";
+                TextLine = TextLine + "Qty".PadLeft(4) + " ";
+                TextLine = TextLine + "Particulars".PadRight(24) + " ";
+                TextLine = TextLine + "Mfg Name".PadRight(10) + " ";
+                TextLine = TextLine + "Batch".PadRight(7) + " ";
+                TextLine = TextLine + "Expiry".PadRight(7) + " ";
+                TextLine = TextLine + "Rate".PadRight(11) + " ";
 
-                TempValue = TempValue + "Amount".PadRight(10);
+                TextLine = TextLine + "Amount".PadRight(10);
 
                 // The leading CRLF ends the dash rule, which was written without a newline.
-                Writer.WriteLine("\r\n" + TempValue);
+                Writer.WriteLine("\r\n" + TextLine);
 
-                for (i = 1; i <= MaximumLines; i++)
+                for (i = 1; i <= PageWidth; i++)
                 {
                     Writer.Write("-");
                 }
@@ -339,46 +339,46 @@ namespace Fennoren.Bill.Transaction
                         {
                             ExpDate = "";
                         }
-                        StringBuilder sb_CONSOLIDATEDBill = new StringBuilder();
+                        StringBuilder sbProductLine = new StringBuilder();
                         // Quantity, MRP and Amount are only padded, never cut, so a long value
                         // pushes later columns right. The text columns are padded and then cut to
                         // an exact width.
-                        sb_CONSOLIDATEDBill.Append(BillProduct.Attributes["Quantity"].Value.PadLeft(4) + " ");
-                        sb_CONSOLIDATEDBill.Append(Strings.Left(BillProduct.Attributes["ProductName"].Value.PadRight(24), 24) + " ");
-                        sb_CONSOLIDATEDBill.Append(Strings.Left(BillProduct.Attributes["ManufacturerCode"].Value.PadRight(10), 10) + " ");
-                        sb_CONSOLIDATEDBill.Append(Strings.Left(BillProduct.Attributes["BatchDescription"].Value.PadRight(7), 7) + " ");
-                        sb_CONSOLIDATEDBill.Append(Strings.Left(ExpDate.PadRight(7), 7) + " ");
-                        sb_CONSOLIDATEDBill.Append(BillProduct.Attributes["MRP"].Value.PadLeft(11) + " ");
-                        sb_CONSOLIDATEDBill.Append(BillProduct.Attributes["Amount"].Value.PadLeft(11));
-                        Writer.WriteLine(sb_CONSOLIDATEDBill.ToString());
+                        sbProductLine.Append(BillProduct.Attributes["Quantity"].Value.PadLeft(4) + " ");
+                        sbProductLine.Append(Strings.Left(BillProduct.Attributes["ProductName"].Value.PadRight(24), 24) + " ");
+                        sbProductLine.Append(Strings.Left(BillProduct.Attributes["ManufacturerCode"].Value.PadRight(10), 10) + " ");
+                        sbProductLine.Append(Strings.Left(BillProduct.Attributes["BatchDescription"].Value.PadRight(7), 7) + " ");
+                        sbProductLine.Append(Strings.Left(ExpDate.PadRight(7), 7) + " ");
+                        sbProductLine.Append(BillProduct.Attributes["MRP"].Value.PadLeft(11) + " ");
+                        sbProductLine.Append(BillProduct.Attributes["Amount"].Value.PadLeft(11));
+                        Writer.WriteLine(sbProductLine.ToString());
                     }
 
                 Writer.WriteLine();
-                for (i = 1; i <= MaximumLines; i++)
+                for (i = 1; i <= PageWidth; i++)
                 {
                     Writer.Write("-");
                 }
                 Writer.WriteLine();
-                TempValue = ("Items : " + BillHeader.Attributes["TotalItems"].Value).PadRight(15);
+                TextLine = ("Items : " + BillHeader.Attributes["TotalItems"].Value).PadRight(15);
                 // Strings.Format with "FIXED" shows at least one digit before the decimal point
                 // and two after it.
-                TempValue = TempValue + ("ROD : " + Strings.Format(BillHeader.Attributes["ROD"].Value,"FIXED")).PadRight(12);
+                TextLine = TextLine + ("ROD : " + Strings.Format(BillHeader.Attributes["ROD"].Value,"FIXED")).PadRight(12);
 
                 // Conversion.Val reads the leading number and treats non-numeric text as 0, which
                 // leaves a blank 20-column slot.
                 if(Conversion.Val(BillHeader.Attributes["DiscountAmount"].Value) > 0)
                 {
-                    TempValue = TempValue + ("Discount : " + BillHeader.Attributes["DiscountAmount"].Value).PadRight(20);
+                    TextLine = TextLine + ("Discount : " + BillHeader.Attributes["DiscountAmount"].Value).PadRight(20);
                 }
                 else
                 {
-                    TempValue = TempValue + "".PadRight(20);
+                    TextLine = TextLine + "".PadRight(20);
                 }
                 // 15 + 12 + 20 + 33 adds up to 80 columns, so the total sits right-aligned at the
                 // edge.
-                TempValue = TempValue + ("Total : " + BillHeader.Attributes["BillAmount"].Value).PadLeft(33);
-                Writer.WriteLine(TempValue);
-                for (i = 1; i <= MaximumLines; i++)
+                TextLine = TextLine + ("Total : " + BillHeader.Attributes["BillAmount"].Value).PadLeft(33);
+                Writer.WriteLine(TextLine);
+                for (i = 1; i <= PageWidth; i++)
                 {
                     Writer.Write("-");
                 }
@@ -399,7 +399,7 @@ namespace Fennoren.Bill.Transaction
                 }
                 Writer.WriteLine(sbAddress_Store.ToString());
 
-                for (i = 1; i <= MaximumLines; i++)
+                for (i = 1; i <= PageWidth; i++)
                 {
                     Writer.Write("-");
                 }
@@ -410,7 +410,7 @@ namespace Fennoren.Bill.Transaction
                 Writer.WriteLine(Footer_Message.PadLeft((int)System.Math.Round(37.0 + Footer_Message.Length / 2.0)));
                 // The last rule has no newline of its own. The forward feed, if any, supplies the
                 // line breaks.
-                for (i = 1; i <= MaximumLines; i++)
+                for (i = 1; i <= PageWidth; i++)
                 {
                     Writer.Write("-");
                 }
@@ -434,7 +434,7 @@ namespace Fennoren.Bill.Transaction
             {
                 // Every failure, including a missing XML node or attribute, is swallowed and
                 // returned as its message text.
-                result1 = E.Message;
+                Status = E.Message;
             }
             finally
             {
@@ -449,7 +449,7 @@ namespace Fennoren.Bill.Transaction
             }
 
 
-            return result1;
+            return Status;
         }
 
         #endregion Create Print
