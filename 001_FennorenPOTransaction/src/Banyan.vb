@@ -43,7 +43,7 @@ Public Class Banyan : Implements Interfaces.IPOPrint
     Public Function CreatePrint() As Object Implements Interfaces.IPOPrint.CreatePrint
 
         Dim DirectTaxAmt As Double = 0.0
-        Dim ReportMode As String
+        Dim SupplierName As String
         Dim POCopyHeaderXML As String
         Dim dsPoCopyHeader As DataSet
         Dim POCopyDetailXML As String
@@ -64,14 +64,14 @@ Public Class Banyan : Implements Interfaces.IPOPrint
         Dim SubTotal As Double
         Dim VatAmt As Double
         Dim TotalTax As Double
-        Dim strDouble As String
+        Dim AmountFormat As String
         Dim sr As System.IO.StringReader
         Dim srr As System.IO.StringReader
         Dim CompleteAdress As System.Text.StringBuilder = New System.Text.StringBuilder()
         Dim POHeader As XmlNode
-        Dim stradd1 As String
+        Dim SupplierCode As String
         Dim suppAddress As System.Text.StringBuilder = New System.Text.StringBuilder()
-        Dim RecieveDate As String
+        Dim ValidUpto As String
         Dim StockTaken As Double
         Dim ClientName As String
         SubTotal = 0.0
@@ -89,7 +89,7 @@ Public Class Banyan : Implements Interfaces.IPOPrint
             ' Grouping follows the current culture's group sizes, not the comma positions in this
             ' pattern. Under en-US, 1234567.5 gives "1,234,567.50", and 0.5 gives ".50" with no
             ' leading zero.
-            strDouble = "##,##,##,###.00"
+            AmountFormat = "##,##,##,###.00"
             Dim report As New RPO4Banyan
             Dim ParameterTable As Hashtable
             ParameterTable = New Hashtable()
@@ -168,7 +168,7 @@ Public Class Banyan : Implements Interfaces.IPOPrint
                 ' Val stops at the first character it cannot read, so "1,250.00" adds 1 and a
                 ' non-numeric value adds 0.
                 DirectTaxAmt += Val(Product.Attributes("NetAmount").value)
-                report.lblAmt.Text = "Rs." + Format(DirectTaxAmt, strDouble)
+                report.lblAmt.Text = "Rs." + Format(DirectTaxAmt, AmountFormat)
 
             Next Product
 
@@ -211,14 +211,14 @@ Public Class Banyan : Implements Interfaces.IPOPrint
                 CompleteAdress.Append("Phone : " & StoreAttributes.Attributes("LandLine").Value)
             End If
             report.lblStoreAddress.Text = CompleteAdress.ToString()
-            stradd1 = POHeader.Attributes("SupplierCode").Value
+            SupplierCode = POHeader.Attributes("SupplierCode").Value
 
 
             'BINDING AND CALLING OF STORED PROCEDURE TO GET SUPPLIER ADDRESS 
 
 
-            If stradd1 <> "0" Then
-                SupplierResult = POPrintHelper.GetResult4StoredProcedure("ssp_GetSupplierDetails4PrintOut", stradd1)
+            If SupplierCode <> "0" Then
+                SupplierResult = POPrintHelper.GetResult4StoredProcedure("ssp_GetSupplierDetails4PrintOut", SupplierCode)
                 If SupplierResult.Contains("<SupplierDetails>") Then
                     xmlDocSupplier = New XmlDocument
                     xmlDocSupplier.LoadXml(SupplierResult)
@@ -231,9 +231,9 @@ Public Class Banyan : Implements Interfaces.IPOPrint
             SupplierAttributes = xmlDocSupplier?.DocumentElement.SelectSingleNode("//SupplierDetails/Supplier")
 
             If SupplierAttributes?.Attributes("SupplierName").Value <> "" Or SupplierAttributes?.Attributes("SupplierName").Value IsNot Nothing Then
-                        ReportMode = SupplierAttributes.Attributes("SupplierName").Value
+                        SupplierName = SupplierAttributes.Attributes("SupplierName").Value
             End If
-            report.lblSupplierAddress.Text = ReportMode
+            report.lblSupplierAddress.Text = SupplierName
 
             If SupplierAttributes?.Attributes("SupplierName").Value <> "" Then
                 ' The name is followed by a comma and a line break, ahead of the address lines.
@@ -262,8 +262,8 @@ Public Class Banyan : Implements Interfaces.IPOPrint
             ' the label shows the PO date plus 30 days as day/month/year. With 0, the label keeps
             ' its designed text.
             If SupplierAttributes?.Attributes("POValidityDays").Value <> 0 Then
-                RecieveDate = CDate(Helper.DateFormat(POHeader.Attributes("PODate").Value)).AddDays(SupplierAttributes.Attributes("POValidityDays").Value)
-                report.lblValidUpto.Text = Format(CDate(RecieveDate), "dd/MM/yyyy")
+                ValidUpto = CDate(Helper.DateFormat(POHeader.Attributes("PODate").Value)).AddDays(SupplierAttributes.Attributes("POValidityDays").Value)
+                report.lblValidUpto.Text = Format(CDate(ValidUpto), "dd/MM/yyyy")
             End If
 
             report.lblPlaceofDelivery.Text = ClientName
