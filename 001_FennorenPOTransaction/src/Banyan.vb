@@ -63,7 +63,6 @@ Public Class Banyan : Implements Interfaces.IPOPrint
         Dim TotalAmount As Double
         Dim SubTotal As Double
         Dim VatAmt As Double
-        Dim TotalTax As Double
         Dim AmountFormat As String
         Dim sr As System.IO.StringReader
         Dim srr As System.IO.StringReader
@@ -77,7 +76,6 @@ Public Class Banyan : Implements Interfaces.IPOPrint
         SubTotal = 0.0
         VatAmt = 0.0
         TotalAmount = 0.0
-        TotalTax = 0.0
         StockTaken = 0.0
         Try
             ' The helper may hand back a connection that is already open, so Open is called only
@@ -126,9 +124,8 @@ Public Class Banyan : Implements Interfaces.IPOPrint
 
                 Next PORow
 
-                ' TotalTax holds the pre-VAT sum. For lines of 100.00 and 50.00 with VAT of 5.00
+                ' For lines of 100.00 and 50.00 with VAT of 5.00
                 ' and 2.50, SubTotal is 150, VatAmt is 7.5 and TotalAmount is 157.5.
-                TotalTax = SubTotal
                 TotalAmount = SubTotal + VatAmt
             End If
 
@@ -157,7 +154,6 @@ Public Class Banyan : Implements Interfaces.IPOPrint
             ds = New DataSet("Products")
             ds.ReadXml(sr)
             ds.Tables(0).TableName = "Products"
-            Dim ProductCount As Integer = ds.Tables(0).Rows.Count
 
             'STORING NODE IN XML NOE
             POHeader = xmlDocPOCopyHeader.DocumentElement.SelectSingleNode("//POCopy/PO")
@@ -295,7 +291,7 @@ Public Class Banyan : Implements Interfaces.IPOPrint
                 report.lblTax.Text = Format(dsPoCopyHeader.Tables(0).Rows(0)("TotalVat"), "FIXED")
                 report.lblTotAmt.Text = Format(dsPoCopyHeader.Tables(0).Rows(0)("TotalAmount"), "FIXED")
             Else
-                    report.lblAmt.Text = Format(TotalTax, "FIXED")
+                    report.lblAmt.Text = Format(SubTotal, "FIXED")
                 report.lblTax.Text = Format(VatAmt, "FIXED")
                 report.lblTotAmt.Text = Format(TotalAmount, "FIXED")
 
@@ -303,13 +299,11 @@ Public Class Banyan : Implements Interfaces.IPOPrint
 
             If Print_IsPending = False Then
                     ' The stored total is passed in the text form it had in the header XML.
-                    Dim amountStr As String = dsPoCopyHeader.Tables(0).Rows(0)("TotalAmount").ToString()
-                    report.lblAmtInWords.Text = Helper.AmountInWords(amountStr)
+                    report.lblAmtInWords.Text = Helper.AmountInWords(dsPoCopyHeader.Tables(0).Rows(0)("TotalAmount").ToString())
             Else
                     ' Converting the Double to a string drops trailing zeros, so 157.50 is passed
                     ' as "157.5".
-                    Dim AmountInWords As String = TotalAmount
-                    report.lblAmtInWords.Text = Helper.AmountInWords(AmountInWords)
+                    report.lblAmtInWords.Text = Helper.AmountInWords(TotalAmount)
             End If
 
 
